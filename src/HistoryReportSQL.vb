@@ -1,7 +1,7 @@
 Imports POSMySQL.POSControl
 Imports MySql.Data.MySqlClient
 
-Friend Class HistoryReportSQL
+Public Class HistoryReportSQL
     Public Shared Function CreateHistoryOfChangePromotionReport(ByVal dbUtil As CDBUtil, _
                                                            ByVal objCnn As MySqlConnection, _
                                                            ByVal frontFunctionID() As Integer, _
@@ -314,7 +314,7 @@ Friend Class HistoryReportSQL
             joinOrderCon = "((ot.TransactionID = hmt.TransactionID AND ot.ComputerID = hmt.ComputerID) " & _
                            "OR (ot.TransactionID = hmt.ToTransactionID AND ot.ComputerID = hmt.ToComputerID))"
 
-            sql = "Insert INTO MoveTableTemp" & posComID & " Select hmt.TransactionID, hmt.ComputerID, hmt.TableID, t1.TableName, hmt.ToTransactionID, " & _
+            sql = "Insert INTO MoveTableTemp" & posComID & " Select Distinct hmt.TransactionID, hmt.ComputerID, hmt.TableID, t1.TableName, hmt.ToTransactionID, " & _
                  " hmt.ToComputerID, hmt.ToTableID, t2.TableName, hmt.MoveStaffID, s.StaffCode, " & _
                  " s.StaffFirstName, s.StaffLastName, hmt.MoveDateTime, hmt.MoveComputerID, hmt.FrontFunctionID, hmt.HistoryNote " & _
                  "From SelectTransactionTemp" & posComID & " ot, HistoryOfMoveTable hmt, " & _
@@ -340,7 +340,7 @@ Friend Class HistoryReportSQL
             joinOrderCon = "((ot.TransactionID = hmo.TransactionID AND ot.ComputerID = hmo.ComputerID) " & _
                            "OR (ot.TransactionID = hmo.ToTransactionID AND ot.ComputerID = hmo.ToComputerID))"
 
-            sql = "Insert INTO MoveOrderTemp" & posComID & " Select hmo.TransactionID, hmo.ComputerID, hmo.TableID, hmo.ProductID, p.ProductName, " & _
+            sql = "Insert INTO MoveOrderTemp" & posComID & " Select Distinct hmo.TransactionID, hmo.ComputerID, hmo.TableID, hmo.ProductID, p.ProductName, " & _
                 " hmo.OrderAmount, hmo.ToTransactionID, hmo.ToComputerID, hmo.ToTableID, hmo.MoveAmount, " & _
                 " hmo.MoveStaffID, s.StaffCode, s.StaffFirstName, s.StaffLastName, hmo.MoveDateTime, hmo.MoveComputerID, " & _
                 " hmo.FrontFunctionID, hmo.HistoryNote From SelectTransactionTemp" & posComID & " ot, HistoryOfMoveOrderDetail hmo, " & _
@@ -349,7 +349,7 @@ Friend Class HistoryReportSQL
                 " hmo.FrontFunctionID IN (10, 13) "
             dbUtil.sqlExecute(sql, objCnn)
 
-            sql = "Insert INTO MoveOrderTemp" & posComID & " Select hmo.TransactionID, hmo.ComputerID, hmo.TableID, hmo.ProductID, hmo.OtherProductName, " & _
+            sql = "Insert INTO MoveOrderTemp" & posComID & " Select Distinct hmo.TransactionID, hmo.ComputerID, hmo.TableID, hmo.ProductID, hmo.OtherProductName, " & _
                  " hmo.OrderAmount, hmo.ToTransactionID, hmo.ToComputerID, hmo.ToTableID, hmo.MoveAmount, " & _
                  " hmo.MoveStaffID, s.StaffCode, s.StaffFirstName, s.StaffLastName, hmo.MoveDateTime, hmo.MoveComputerID, " & _
                  " hmo.FrontFunctionID, hmo.HistoryNote From SelectTransactionTemp" & posComID & " ot, HistoryOfMoveOrderDetail hmo, " & _
