@@ -496,7 +496,7 @@ Public Class HistoryReportSQL
                   " ot2.TransactionStatusID as ToTransactionStatusID, ot2.SaleDate as ToSaleDate, mt.HistoryNote From MoveOrderTemp" & posComID & " mt, MoveTransactionDetailTemp" & posComID & " ot1, " & _
                   " TableNo t1, TableNo t2, MoveTransactionDetailTemp" & posComID & " ot2 Where " & _
                   "mt.TransactionID = ot1.TransactionID AND mt.ComputerID = ot1.ComputerID AND " & _
-                  " t1.TableID = mt.TableID AND t2.TableID = mt.ToTableID AND mt.TableID <> 0 AND mt.TableID <> 0 AND " & _
+                  " t1.TableID = mt.TableID AND t2.TableID = mt.ToTableID AND mt.TableID <> 0 AND mt.ToTableID <> 0 AND " & _
                   " mt.ToTransactionID = ot2.TransactionID AND mt.ToComputerID = ot2.ComputerID "
             dbUtil.sqlExecute(sql, objCnn)
             sql = "Insert INTO GenerateHistoryReportTemp" & posComID & "(TransactionID, ComputerID, TableName, " & _
@@ -506,7 +506,7 @@ Public Class HistoryReportSQL
                   " FromTransactionStatusID, FromSaleDate, ToDocType, " & _
                   " ToReceiptYear, ToReceiptMonth, ToReceiptID, ToDocumentTypeHeader, " & _
                   " ToTransactionStatusID, ToSaleDate, HistoryNote) " & _
-                  "Select  mt.TransactionID, mt.ComputerID, '', mt.ToTransactionID, mt.ToComputerID, '' as ToTableName, " & _
+                  "Select  mt.TransactionID, mt.ComputerID, (Select TableName From TableNo Where TableID = mt.TableID), mt.ToTransactionID, mt.ToComputerID, (Select TableName From TableNo Where TableID = mt.ToTableID) as ToTableName, " & _
                   "mt.MoveStaffCode, mt.MoveStaffFirstName, mt.MoveStaffLastName, " & _
                   " mt.MoveDateTime, mt.MoveComputerID, mt.FrontFunctionID, mt.ProductName, mt.OrderAmount, mt.MoveAmount, " & _
                   " ot1.DocType as FromDocType, ot1.ReceiptYear as FromReceiptYear, ot1.ReceiptMonth as FromReceiptMonth, " & _
@@ -517,7 +517,7 @@ Public Class HistoryReportSQL
                   " ot2.TransactionStatusID as ToTransactionStatusID, ot2.SaleDate as ToSaleDate, mt.HistoryNote From MoveOrderTemp" & posComID & " mt, MoveTransactionDetailTemp" & posComID & " ot1, " & _
                   " MoveTransactionDetailTemp" & posComID & " ot2 Where " & _
                   "mt.TransactionID = ot1.TransactionID AND mt.ComputerID = ot1.ComputerID AND " & _
-                  " mt.TableID = 0 AND mt.TableID = 0 AND mt.ToTransactionID = ot2.TransactionID AND " & _
+                  " (mt.TableID = 0 OR mt.ToTableID = 0) AND mt.ToTransactionID = ot2.TransactionID AND " & _
                   " mt.ToComputerID = ot2.ComputerID "
             dbUtil.sqlExecute(sql, objCnn)
         End If

@@ -169,6 +169,14 @@ Public Class ReportTests
 
         Assert.Equal("", resultText)
         AssertOrderHistoryOfShop1(dt)
+
+        ' An order moved from table T1 to no table is listed as well.
+        Insert("HistoryOfMoveOrderDetail", "TransactionID, ComputerID, TableID, ProductID, OrderAmount, ToTransactionID, ToComputerID, ToTableID, " &
+               "MoveAmount, MoveStaffID, MoveDateTime, MoveComputerID, FrontFunctionID", 20, 1, 1, 7, 1, 21, 1, 0, 1, 1, "2026-12-02 10:45", 5, 10)
+        dt = OrderReportByDate({1})
+        Assert.Equal({"01 December 2026", "09:05", "02 December 2026", "10:30", "10:45", "11:00"}, Col(dt, "MoveDateTime"))
+        Assert.Equal({"", "T1", "", "T1", "T1", "T2"}, Col(dt, "FromTableName"))
+        Assert.Equal({"", "T2", "", "T2", "", ""}, Col(dt, "ToTableName"))
     End Sub
 
     <Fact>
