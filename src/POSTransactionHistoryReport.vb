@@ -20,15 +20,13 @@ Public Class POSTransactionHistoryReport
                                                               ByRef dtHistoryReport As DataTable, _
                                                               ByRef resultText As String) As Boolean
         ' The dates and lookups are built before the Try. An invalid day, month or year throws to
-        ' the caller instead of returning False. dateFrom is reused for the end date only after
-        ' the start string has been taken.
+        ' the caller instead of returning False.
         Dim dateFrom As Date = New Date(yearFrom, monthFrom, dayFrom)
         Dim dtChangePromoHist As DataTable
 
         Dim strDatefrom As String = pRoMiSeUtil.pRoMiSeUtil.FormatDateForMySQL(dateFrom)
 
-        dateFrom = New Date(yearTo, monthTo, dayTo)
-        Dim strDateTo As String = pRoMiSeUtil.pRoMiSeUtil.FormatDateForMySQL(dateFrom)
+        Dim strDateTo As String = pRoMiSeUtil.pRoMiSeUtil.FormatDateForMySQL(New Date(yearTo, monthTo, dayTo))
 
         Dim frontSystemType As Integer = HistoryReportSQL.GetFrontSystemType(dbUtil, conn)
         Dim dtbFrontFunction As DataTable = HistoryReportSQL.ListFrontFunctionData(dbUtil, conn)
@@ -318,8 +316,7 @@ Public Class POSTransactionHistoryReport
 
         Dim strDatefrom As String = pRoMiSeUtil.pRoMiSeUtil.FormatDateForMySQL(dateFrom)
 
-        dateFrom = New Date(yearTo, monthTo, dayTo)
-        Dim strDateTo As String = pRoMiSeUtil.pRoMiSeUtil.FormatDateForMySQL(dateFrom)
+        Dim strDateTo As String = pRoMiSeUtil.pRoMiSeUtil.FormatDateForMySQL(New Date(yearTo, monthTo, dayTo))
 
         Dim frontSystemType As Integer = HistoryReportSQL.GetFrontSystemType(dbUtil, conn)
 
