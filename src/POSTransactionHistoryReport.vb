@@ -481,7 +481,7 @@ Public Class POSTransactionHistoryReport
         Dim moveAmount As String
         Dim prodName As String
         Dim frontFunctionName As String
-        Dim fromRecieptNo As String
+        Dim fromReceiptNo As String
         Dim fromTableName As String
         Dim toReceiptNo As String
         Dim toTableName As String
@@ -580,7 +580,7 @@ Public Class POSTransactionHistoryReport
             If dtHistRawData.Rows(rowcnt)("FromReceiptID") = 0 Then
                 fromRef = "(" & dtHistRawData.Rows(rowcnt)("TransactionID") & "/" & dtHistRawData.Rows(rowcnt)("ComputerID") & ")"
                 fromReceiptID = -1
-                fromRecieptNo = ""
+                fromReceiptNo = ""
             Else
                 ' A null header is written back into the raw table as "" so that the concatenation
                 ' and GetReceiptHeader receive a string. This changes the caller's raw DataTable.
@@ -591,7 +591,7 @@ Public Class POSTransactionHistoryReport
                 fromRef = "#" & dtHistRawData.Rows(rowcnt)("FromDocumentTypeHeader") & "/" & dtHistRawData.Rows(rowcnt)("FromReceiptID")
                 fromReceiptID = dtHistRawData.Rows(rowcnt)("FromReceiptID")
 
-                fromRecieptNo = pRoMiSeUtil.pRoMiSeUtil.GetReceiptHeader(dtHistRawData.Rows(rowcnt)("FromDocumentTypeHeader") _
+                fromReceiptNo = pRoMiSeUtil.pRoMiSeUtil.GetReceiptHeader(dtHistRawData.Rows(rowcnt)("FromDocumentTypeHeader") _
                                                                          , dtHistRawData.Rows(rowcnt)("FromReceiptYear") _
                                                                          , dtHistRawData.Rows(rowcnt)("FromReceiptMonth") _
                                                                          , dtHistRawData.Rows(rowcnt)("FromReceiptID"))
@@ -652,7 +652,7 @@ Public Class POSTransactionHistoryReport
                                                     dtHistRawData.Rows(rowcnt)("ToComputerID"), _
                                                     fromTableName, _
                                                     toTableName, _
-                                                    fromRecieptNo, _
+                                                    fromReceiptNo, _
                                                     toReceiptNo, _
                                                     fromReceiptID, _
                                                     toReceiptID, _
